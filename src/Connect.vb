@@ -29,7 +29,7 @@ Public Class Connect
         ' host has finished starting. Any other connect mode adds nothing.
         If connectMode = Extensibility.ext_ConnectMode.ext_cm_AfterStartup Then
             Dim cmds As EnvDTE.Commands
-            Dim cmdBars As Microsoft.Office.Core._CommandBars
+            Dim cmdBars As Microsoft.VisualStudio.CommandBars._CommandBars
             Dim args() As Object = {}
             cmds = applicationObject.Commands
             cmdBars = applicationObject.CommandBars
@@ -41,8 +41,8 @@ Public Class Connect
                 Dim command As EnvDTE.Command = cmds.AddNamedCommand(addInInstance, "CodeLib", "CodeLib", _
                 "Executes the command for Code Library", True, 0, args, vsCommandStatus.vsCommandStatusSupported + vsCommandStatus.vsCommandStatusEnabled)
                 'Find the Standard command bar
-                Dim standardBar As Microsoft.Office.Core.CommandBar = cmdBars.Item("Standard")
-                Dim c As Microsoft.Office.Core.CommandBarControl
+                Dim standardBar As Microsoft.VisualStudio.CommandBars.CommandBar = cmdBars.Item("Standard")
+                Dim c As Microsoft.VisualStudio.CommandBars.CommandBarControl
                 ' Passing the current control count as the position places the button toward
                 ' the end of the Standard bar.
                 c = command.AddControl(standardBar, standardBar.Controls.Count)
@@ -94,7 +94,7 @@ Public Class Connect
         If executeOption = vsCommandExecOption.vsCommandExecOptionDoDefault Then
             If commandName = "CodeLib.Connect.CodeLib" Then
 
-                Dim p As New Process
+                Dim p As New System.Diagnostics.Process
 
                 ' GetSetting reads the per-user Visual Basic program settings in the registry
                 ' and returns "" when the key is missing.
