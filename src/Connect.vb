@@ -94,22 +94,23 @@ Public Class Connect
         If executeOption = vsCommandExecOption.vsCommandExecOptionDoDefault Then
             If commandName = "CodeLib.Connect.CodeLib" Then
 
-                Dim p As New System.Diagnostics.Process
+                Using p As New System.Diagnostics.Process
 
-                ' GetSetting reads the per-user Visual Basic program settings in the registry
-                ' and returns "" when the key is missing.
-                Dim value As String = GetSetting("welleVik", "Settings", "Prog", "")
+                    ' GetSetting reads the per-user Visual Basic program settings in the registry
+                    ' and returns "" when the key is missing.
+                    Dim value As String = GetSetting("welleVik", "Settings", "Prog", "")
 
-                ' With no install folder saved, nothing is launched.
-                If value <> "" Then
-                    ' The stored value must be a folder without a trailing backslash. For
-                    ' example, folder D gives D\CodeLib.exe.
-                    p.StartInfo.FileName = value & "\CodeLib.exe"
-                    p.Start()
-                    handled = True
-                    Exit Sub
-                End If
+                    ' With no install folder saved, nothing is launched.
+                    If value <> "" Then
+                        ' The stored value must be a folder without a trailing backslash. For
+                        ' example, folder D gives D\CodeLib.exe.
+                        p.StartInfo.FileName = value & "\CodeLib.exe"
+                        p.Start()
+                        handled = True
+                        Exit Sub
+                    End If
 
+                End Using
             End If
         End If
 
