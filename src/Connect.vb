@@ -42,10 +42,9 @@ Public Class Connect
                 "Executes the command for Code Library", True, 0, args, vsCommandStatus.vsCommandStatusSupported + vsCommandStatus.vsCommandStatusEnabled)
                 'Find the Standard command bar
                 Dim standardBar As Microsoft.VisualStudio.CommandBars.CommandBar = cmdBars.Item("Standard")
-                Dim c As Microsoft.VisualStudio.CommandBars.CommandBarControl
                 ' Passing the current control count as the position places the button toward
                 ' the end of the Standard bar.
-                c = command.AddControl(standardBar, standardBar.Controls.Count)
+                command.AddControl(standardBar, standardBar.Controls.Count)
             Catch ex As Exception
             End Try
         End If
