@@ -55,7 +55,7 @@ Public Class Connect
     '''<param name='custom'>Array of parameters that are host application specific.</param>
     '''<seealso class='IDTExtensibility2' />
     Public Sub OnDisconnection(ByVal disconnectMode As Extensibility.ext_DisconnectMode, ByRef custom As Array) Implements Extensibility.IDTExtensibility2.OnDisconnection
-        Dim showWindowCmd As EnvDTE.Command
+        Dim command As EnvDTE.Command
         Dim cmds As EnvDTE.Commands
 
         ' The command is deleted only when the user unloads the add-in. On host shutdown or
@@ -65,8 +65,8 @@ Public Class Connect
         Else
             cmds = applicationObject.Commands
             Try
-                showWindowCmd = cmds.Item("CodeLib.Connect.CodeLib", 1)
-                showWindowCmd.Delete()
+                command = cmds.Item("CodeLib.Connect.CodeLib", 1)
+                command.Delete()
             Catch ex As Exception
             End Try
             winToolWindow = Nothing
